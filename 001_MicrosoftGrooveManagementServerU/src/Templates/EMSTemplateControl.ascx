@@ -1,0 +1,1 @@
+<%@ Control Inherits="Microsoft.GrooveManagementServer.UI.Templates.EMSTemplateControl" %>
