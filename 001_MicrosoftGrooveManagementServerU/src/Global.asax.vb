@@ -272,6 +272,8 @@ Public Class [Global]
         System.Web.HttpContext.Current.Response.Expires = 0
         System.Web.HttpContext.Current.Response.AddHeader("Cache-Control", "no-cache")
         System.Web.HttpContext.Current.Response.AddHeader("Pragma", "no-cache")
+        ' Mono writes Cache-Control from the cache policy alone once Expires has made one.
+        System.Web.HttpContext.Current.Response.Cache.SetCacheability(HttpCacheability.NoCache)
 
         ' Fires when the session is started
     End Sub

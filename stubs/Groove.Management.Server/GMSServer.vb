@@ -75,11 +75,12 @@ Public Class GMSServer
     End Sub
 
     ''' <summary>
-    ''' Saves the data set to the writable copy.
+    ''' Saves the data set of the instance, if one was made, to the writable copy.
     ''' </summary>
-    Public Sub Shutdown()
-        Directory.CreateDirectory(Path.GetDirectoryName(m_DataFile))
-        Data.WriteXml(m_DataFile)
+    Public Shared Sub Shutdown()
+        If m_Instance Is Nothing Then Return
+        Directory.CreateDirectory(Path.GetDirectoryName(m_Instance.m_DataFile))
+        m_Instance.Data.WriteXml(m_Instance.m_DataFile)
     End Sub
 
 End Class
