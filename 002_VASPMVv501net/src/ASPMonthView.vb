@@ -846,7 +846,7 @@ Imports System.ComponentModel.Design
         lURL = lURL & "<TR>"
 
         If m_ViewSource Then
-            m_Source = lURL
+            m_Source = m_Source & lURL
         Else
             Response.Write(lURL)
         End If
@@ -1231,7 +1231,7 @@ Imports System.ComponentModel.Design
         ' In every fixed-language table lDay 1 is Sunday and 7 is Saturday, matching lStartDay.
         Select Case m_LanguageSetting
             Case ASPLanguageSetting.mvDefault
-                ForceDayName = WeekdayName(lDay, True, FirstDayOfWeek.System)
+                ForceDayName = WeekdayName(lDay, True, Microsoft.VisualBasic.FirstDayOfWeek.System)
             Case ASPLanguageSetting.mvEnglish
                 Select Case lDay
                     Case 2 : ForceDayName = "M"
