@@ -195,7 +195,7 @@ Public Class ReportFilterLogic
             If FilterDefsStr(i) <> String.Empty Then
                 FilterDefStr = FilterDefsStr(i).Split(":"c)
                 m_FilterDefs(i).SQLName = FilterDefStr(0)
-                m_FilterDefs(i).LocalizedName = GMSResource.GetString("Data." + FilterDefStr(0))
+                m_FilterDefs(i).LocalizedName = GMSResource.GetString("Data." + CleanSpaces(FilterDefStr(0)))
                 m_FilterDefs(i).Type = CType(CInt(FilterDefStr(1)), FilterTypes)
                 m_FilterDefs(i).DropDownType = CType(CInt(FilterDefStr(2)), DropDownTypes)
                 m_FilterDefs(i).ValueColumnName = FilterDefStr(3)
