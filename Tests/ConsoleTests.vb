@@ -4,42 +4,25 @@ Imports Groove.Management.Server
 Imports Microsoft.GrooveManagementServer.UI
 Imports Microsoft.GrooveManagementServer.UI.Controls
 
-Public Class ConsoleSite
-    Inherits WebSite
-
-    Public Shared ReadOnly WebRoot As String = Path.Combine(RepoRoot, "001_MicrosoftGrooveManagementServerU", "src")
-
-    Public Sub New()
-        MyBase.New(18080, "/GMS", PrepareWebRoot())
-    End Sub
-
-    ' A fresh data file, so Application_Start finds the default domain still to be localized.
-    Private Shared Function PrepareWebRoot() As String
-        File.Delete(Path.Combine(WebRoot, "App_Data", "GMSData.xml"))
-        Return WebRoot
-    End Function
-
-End Class
-
+<Collection("Web")>
 Public Class ConsoleWebTests
-    Implements IClassFixture(Of ConsoleSite)
 
-    Private ReadOnly m_Site As ConsoleSite
+    Private ReadOnly m_Site As WebSite
 
-    Public Sub New(ByVal site As ConsoleSite)
+    Public Sub New(ByVal site As WebSite)
         m_Site = site
     End Sub
 
     <Fact>
     Public Sub AnyPageEndsOnTheExpiryMessageInTheBrowserLanguage()
-        Dim German As HttpWebResponse = m_Site.Get("default.aspx", "de-DE,en;q=0.5")
+        Dim German As HttpWebResponse = m_Site.Get(WebSite.ConsoleUrl & "default.aspx", "de-DE,en;q=0.5")
         Assert.EndsWith("/GMS/error.aspx", German.ResponseUri.AbsolutePath)
         Assert.Contains("Diese Betaversion von Verwaltungskonsole ist abgelaufen.", WebSite.Body(German))
-        Assert.Contains("This beta version of Management Console has expired.", WebSite.Body(m_Site.Get("reports.aspx", "fr")))
-        Assert.Contains("This beta version of Management Console has expired.", WebSite.Body(m_Site.Get("default.aspx")))
+        Assert.Contains("This beta version of Management Console has expired.", WebSite.Body(m_Site.Get(WebSite.ConsoleUrl & "reports.aspx", "fr")))
+        Assert.Contains("This beta version of Management Console has expired.", WebSite.Body(m_Site.Get(WebSite.ConsoleUrl & "default.aspx")))
 
         ' Application_Start localized the stand-in's default domain from the resources.
-        Dim Data As String = File.ReadAllText(Path.Combine(ConsoleSite.WebRoot, "App_Data", "GMSData.xml"))
+        Dim Data As String = File.ReadAllText(Path.Combine(WebSite.ConsoleRoot, "App_Data", "GMSData.xml"))
         Assert.Contains("<Name>Default Domain</Name>", Data)
         Assert.Contains("<NeedsLocalization>false</NeedsLocalization>", Data)
     End Sub
@@ -47,17 +30,17 @@ Public Class ConsoleWebTests
     <Fact>
     Public Sub BackslashInThePathGivesTheLocalizedNotFoundText()
         ' "error.aspx" in the path lets the request past the expiry check to the path check.
-        Assert.Contains("Die angeforderte Seite wurde nicht gefunden.", WebSite.Body(m_Site.Get("x%5Cerror.aspx", "de-DE")))
+        Assert.Contains("Die angeforderte Seite wurde nicht gefunden.", WebSite.Body(m_Site.Get(WebSite.ConsoleUrl & "x%5Cerror.aspx", "de-DE")))
     End Sub
 
     <Fact>
     Public Sub OnlyTheResponseThatStartsASessionForbidsCaching()
         Dim Cookies As New CookieContainer()
-        Dim First As HttpWebResponse = m_Site.Get("error.aspx", Nothing, Cookies)
+        Dim First As HttpWebResponse = m_Site.Get(WebSite.ConsoleUrl & "error.aspx", Nothing, Cookies)
         Assert.Equal("no-cache", First.Headers("Cache-Control"))
         Assert.Contains("no-cache", First.Headers("Pragma"))
         First.Close()
-        Dim Second As HttpWebResponse = m_Site.Get("error.aspx", Nothing, Cookies)
+        Dim Second As HttpWebResponse = m_Site.Get(WebSite.ConsoleUrl & "error.aspx", Nothing, Cookies)
         Assert.Null(Second.Headers("Pragma"))
         Second.Close()
     End Sub

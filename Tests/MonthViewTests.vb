@@ -1,27 +1,18 @@
 Imports System.Globalization
 Imports VASPMVv501net
 
-Public Class ExampleSite
-    Inherits WebSite
-
-    Public Sub New()
-        MyBase.New(18081, "/", Path.Combine(RepoRoot, "002_VASPMVv501net", "src"))
-    End Sub
-
-End Class
-
+<Collection("Web")>
 Public Class ExamplePageTests
-    Implements IClassFixture(Of ExampleSite)
 
-    Private ReadOnly m_Site As ExampleSite
+    Private ReadOnly m_Site As WebSite
 
-    Public Sub New(ByVal site As ExampleSite)
+    Public Sub New(ByVal site As WebSite)
         m_Site = site
     End Sub
 
     <Fact>
     Public Sub ExamplePageShowsTheMonthOfTheQueryAndTheStartDate()
-        Dim Page As String = WebSite.Body(m_Site.Get("Example.aspx?MV=2025-07-15"))
+        Dim Page As String = WebSite.Body(m_Site.Get(WebSite.ExampleUrl & "Example.aspx?MV=2025-07-15"))
         Assert.Contains(New Date(2025, 7, 1).ToString("MMMM"), Page)
         Assert.Contains("HREF=""/Example.aspx?MV=" & CStr(New Date(2025, 8, 15)), Page)
         ' The second calendar has no MV2 value, shows its StartDate and posts back through the form.

@@ -1,30 +1,31 @@
-' Serves one part's web root through the host in stubs/WebHost while a test class runs.
-Public MustInherit Class WebSite
+' Serves both parts through Apache + mod_mono with the project's apache.conf while the web tests run.
+<CollectionDefinition("Web")>
+Public Class WebCollection
+    Implements ICollectionFixture(Of WebSite)
+End Class
+
+Public Class WebSite
     Implements IDisposable
 
     Public Shared ReadOnly RepoRoot As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
-    Private m_Host As Diagnostics.Process
-    Public ReadOnly BaseUrl As String
+    Public Shared ReadOnly ConsoleRoot As String = Path.Combine(RepoRoot, "001_MicrosoftGrooveManagementServerU", "src")
+    Public Const ConsoleUrl As String = "http://127.0.0.1:18080/GMS/"
+    Public Const ExampleUrl As String = "http://127.0.0.1:18081/"
 
-    Protected Sub New(ByVal port As Integer, ByVal virtualPath As String, ByVal webRoot As String)
-        ServicePointManager.DefaultConnectionLimit = 20
-        BaseUrl = "http://127.0.0.1:" & port & virtualPath.TrimEnd("/"c) & "/"
-        Dim hostExe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WebHost.exe")
-        m_Host = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & hostExe & """ " & port & " " & virtualPath & " """ & webRoot & """") With {.UseShellExecute = False})
-        For attempt As Integer = 1 To 100
-            Try
-                Using client As New Sockets.TcpClient("127.0.0.1", port)
-                End Using
-                Exit For
-            Catch ex As Sockets.SocketException
-                Threading.Thread.Sleep(200)
-            End Try
-        Next
+    Public Sub New()
+        ' A fresh data file, so Application_Start finds the default domain still to be localized.
+        File.Delete(Path.Combine(ConsoleRoot, "App_Data", "GMSData.xml"))
+        Apache("start")
+    End Sub
+
+    Private Shared Sub Apache(ByVal command As String)
+        Dim Arguments As String = "-f """ & Path.Combine(RepoRoot, "apache.conf") & """ -C ""Define ROOT " & RepoRoot & """ -C ""Define CONSOLE_PORT 18080"" -C ""Define EXAMPLE_PORT 18081"" -k " & command
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("apache2", Arguments) With {.UseShellExecute = False}).WaitForExit()
     End Sub
 
     ''' Requests the page, following redirects, and returns the last response.
-    Public Function [Get](ByVal page As String, Optional ByVal language As String = Nothing, Optional ByVal cookies As CookieContainer = Nothing) As HttpWebResponse
-        Dim request As HttpWebRequest = WebRequest.Create(BaseUrl & page)
+    Public Function [Get](ByVal url As String, Optional ByVal language As String = Nothing, Optional ByVal cookies As CookieContainer = Nothing) As HttpWebResponse
+        Dim request As HttpWebRequest = WebRequest.Create(url)
         request.Timeout = 120000
         request.CookieContainer = If(cookies, New CookieContainer())
         If language IsNot Nothing Then request.Headers.Add("Accept-Language", language)
@@ -42,8 +43,7 @@ Public MustInherit Class WebSite
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not m_Host.HasExited Then m_Host.Kill()
-        m_Host.WaitForExit()
+        Apache("stop")
     End Sub
 
 End Class
