@@ -79,9 +79,15 @@ Public Class ConsoleLogicTests
 
         Dim Unpacked As New ReportFilterLogic(New GMSReportManager(), New GMSUIResourceUtility(Resources(), Cultures))
         Unpacked.LoadFilterDefinitionsFromString(Packed)
+        Assert.Equal(6, Unpacked.FilterDefs.Length)
         Assert.Equal(Logic.FilterDefs(1).LocalizedName, Unpacked.FilterDefs(1).LocalizedName)
         Assert.Equal(Logic.FilterDefs(1).DependsOn, Unpacked.FilterDefs(1).DependsOn)
         Assert.Equal(1, Unpacked.GetDependentRequiredFilter(0))
+
+        ' A report whose filters are all required leaves the field selector empty.
+        Dim RequiredOnly As New ReportFilterLogic(New GMSReportManager(), New GMSUIResourceUtility(Resources(), Cultures))
+        RequiredOnly.LoadFilterDefinitionsFromString(Packed.Substring(0, Packed.IndexOf(";"c) + 1))
+        Assert.Equal(ReportFilterLogic.FilterTypes.NotDefined, RequiredOnly.LoadFieldSelector(New DropDownList()))
     End Sub
 
     <Fact>

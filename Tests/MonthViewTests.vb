@@ -43,6 +43,9 @@ Public Class MonthViewTests
         Assert.EndsWith("</div></div>", Html)
         Assert.Contains(Link(New Date(2025, 7, 31)), Html)
         Assert.Contains(Link(New Date(2025, 6, 15)), Html.Replace("&Circle=", """"))
+        ' From the 31st, the days of a shorter month beside it link to their own dates.
+        Assert.Contains(Link(New Date(2024, 2, 29)), Source("MV=" & CStr(New Date(2024, 3, 31))))
+        Assert.Contains(Link(New Date(2024, 2, 3)), Source("MV=" & CStr(New Date(2024, 1, 31))))
     End Sub
 
     <Fact>

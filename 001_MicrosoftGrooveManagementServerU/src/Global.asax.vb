@@ -470,7 +470,7 @@ Public Class [Global]
         ' one "\n" and not "\r" followed by another escape.
         ReturnString = ReturnString.Replace(vbCrLf, "\n")
         ReturnString = ReturnString.Replace(Chr(13), "\r")
-        ReturnString = ReturnString.Replace(Chr(10), "\f")
+        ReturnString = ReturnString.Replace(Chr(10), "\n")
         ReturnString = ReturnString.Replace(Chr(9), "\t")
 
         'Apostrophes need to be escaped because we put our quotes around javascript strings with apostrophes

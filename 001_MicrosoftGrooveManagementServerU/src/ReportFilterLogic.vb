@@ -185,7 +185,7 @@ Public Class ReportFilterLogic
         Dim FilterDefsStr() As String
         Dim FilterDefStr() As String
 
-        FilterDefsStr = FilterDefString.Split(";"c)
+        FilterDefsStr = FilterDefString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         ReDim m_FilterDefs(FilterDefsStr.Length - 1)
 
         Dim FilterDef As FilterDefinition
@@ -252,10 +252,10 @@ Public Class ReportFilterLogic
                 '' represents {2} of a string of the format used by string.format(". . .", v1, v2).
                 '' Cast into a DateTime {0}.
 
-                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_On"), "{0} <= 'zzz 23:59:29' AND {0} >= 'xxx 00:00:00'"))
+                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_On"), "{0} <= 'zzz 23:59:59' AND {0} >= 'xxx 00:00:00'"))
                 i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_Before"), "{0} < 'xxx 00:00:00'"))
-                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_After"), "{0} > 'xxx 23:59:29'"))
-                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_Between"), "{0} <= 'yyy 23:59:29' AND {0} >= 'xxx 00:00:00'"))
+                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_After"), "{0} > 'xxx 23:59:59'"))
+                i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_Between"), "{0} <= 'yyy 23:59:59' AND {0} >= 'xxx 00:00:00'"))
 
                 If i_FieldType = FilterTypes.DateTimeWithNulls Then
                     '' this list follows the order of DateComparatorIndex
@@ -355,6 +355,7 @@ Public Class ReportFilterLogic
                 End If
             End If
         Next i
+        If i_DDL.Items.Count = 0 Then Return FilterTypes.NotDefined
         If i_selectedindex <> -1 Then
             i_DDL.SelectedIndex = i_selectedindex
         ElseIf i_SelectedItemText <> String.Empty Then

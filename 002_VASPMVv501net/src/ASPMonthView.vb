@@ -576,12 +576,13 @@ Imports System.ComponentModel.Design
     Private Function SubtractOneMonth(ByRef dDate As Date, Optional ByRef vDay As Integer = 0) As String
         Dim i As Integer
         If vDay <> 0 Then
-            i = vDay - Day(dDate)
+            i = vDay - Day(DateAdd(DateInterval.Month, -1, dDate))
         Else
             i = 0
         End If
         ' Shifts one month back and then moves to day vDay of that month. For 15 March 2024 with
-        ' vDay 28: 15 February + (28 - 15) days = 28 February. With vDay 0 only the month changes.
+        ' vDay 28: 15 February + (28 - 15) days = 28 February; 31 March gives 29 February + (28 - 29)
+        ' days. With vDay 0 only the month changes.
         ' The result is returned as a string in the server culture's format.
         SubtractOneMonth = DateAdd(DateInterval.Day, i, DateAdd(DateInterval.Month, -1, dDate))
     End Function
@@ -590,7 +591,7 @@ Imports System.ComponentModel.Design
     Private Function AddOneMonth(ByRef dDate As Date, Optional ByRef vDay As Integer = 0) As String
         Dim i As Integer
         If vDay <> 0 Then
-            i = vDay - Day(dDate)
+            i = vDay - Day(DateAdd(DateInterval.Month, 1, dDate))
         Else
             i = 0
         End If
@@ -900,7 +901,7 @@ Imports System.ComponentModel.Design
             ' but it is safe to cancel out NS browsers!
             m_MULTIBROWSER = InStr(1, Request.ServerVariables("HTTP_USER_AGENT"), "Nav")
             If m_MULTIBROWSER = 0 Then
-                dToday = dCurrent
+                dToday = Today
                 ' Apply a picture 'mv_today.gif' available in location indicated by 'ImagePath' property. 
                 ' This gif should have the same width/height as the DayXX.Gif images. 
                 m_Highlight = m_Highlight & " WIDTH=26 BACKGROUND=" & _
@@ -918,8 +919,8 @@ Imports System.ComponentModel.Design
         ' ForceDayName(1) to ForceDayName(7).
         iCurrentDay = lStartDay
         Do Until iDay > iDaysInMonth
-            ' Prepare first week of month to render
-            If iCurrentDay = 1 Then
+            ' Open the row of each later week; the first week's row is already open
+            If iCurrentDay = 1 And iDay > 1 Then
                 lURL = lURL & "<TR>"
             End If
             ' Assign current day to replace in DHTML code for current day of month being rendered
@@ -935,7 +936,7 @@ Imports System.ComponentModel.Design
                 Replace(lDhtml, "#PAGE#", m_URL)
             lNavigation = Replace(lDhtml, "#QUERYSTRING#", "?" & m_ComponentID & "=" & lTag & m_QueryString)
 
-            ' This branch compares with dToday, which holds dCurrent only when the ShowToday block
+            ' This branch compares with dToday, which holds today's date only when the ShowToday block
             ' above assigned it. Otherwise dToday keeps the Date default and no cell here takes
             ' m_Highlight.
             If m_ForceDHTML Then

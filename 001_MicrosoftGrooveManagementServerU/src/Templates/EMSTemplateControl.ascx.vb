@@ -47,6 +47,7 @@ Public Class EMSTemplateControl
 
         'get the localized file path for the page
         m_LocalizedPath = GMSResource.CultureName
+        MyBase.OnInit(e)
     End Sub
 
     ''' <summary>
