@@ -435,37 +435,37 @@ Imports System.ComponentModel.Design
 
     ' ====================================================================
     Private Sub RenderPosition()
-        Dim m_Style As String
-        Dim m_Left As String
-        Dim m_Top As String
-        Dim m_Zindex As String
+        Dim lStyle As String
+        Dim lLeft As String
+        Dim lTop As String
+        Dim lZindex As String
         ' Each style key is looked up in upper case and then in lower case.
-        m_Style = Me.Style("POSITION")
-        If m_Style = "" Then m_Style = Me.Style("position")
-        m_Left = Me.Style("LEFT")
-        If m_Left = "" Then m_Left = Me.Style("left")
-        m_Top = Me.Style("TOP")
-        If m_Top = "" Then m_Top = Me.Style("top")
-        m_Zindex = Me.Style("Z-INDEX")
-        If m_Zindex = "" Then m_Zindex = Me.Style("z-index")
+        lStyle = Me.Style("POSITION")
+        If lStyle = "" Then lStyle = Me.Style("position")
+        lLeft = Me.Style("LEFT")
+        If lLeft = "" Then lLeft = Me.Style("left")
+        lTop = Me.Style("TOP")
+        If lTop = "" Then lTop = Me.Style("top")
+        lZindex = Me.Style("Z-INDEX")
+        If lZindex = "" Then lZindex = Me.Style("z-index")
 
         ' Provision the old asp way to manipulate position
         m_Position = ""
         ' Position "absolute", left "10px", top "20px" and z-index "5" give "z-index:5;
         ' position:absolute; left:10px; top:20px". Left and top are used only together with
         ' position, and z-index alone gives "z-index:5".
-        If ((Not m_Style = "") Or (Not m_Zindex = "")) Then
+        If ((Not lStyle = "") Or (Not lZindex = "")) Then
             ' prepare style to recognize z-index
-            If (Not m_Zindex = "") Then m_Position = m_Position & "z-index:" & m_Zindex
+            If (Not lZindex = "") Then m_Position = m_Position & "z-index:" & lZindex
             ' prepare style to recognize position
-            If Not (m_Style = "") Then
-                If Not (m_Zindex = "") Then m_Position = m_Position & "; "
-                m_Position = m_Position & "position:" & m_Style
+            If Not (lStyle = "") Then
+                If Not (lZindex = "") Then m_Position = m_Position & "; "
+                m_Position = m_Position & "position:" & lStyle
             End If
             ' prepare style to recognize left % 
-            If (Not (m_Left = "") And Not (m_Style = "")) Then m_Position = m_Position & "; left:" & m_Left
+            If (Not (lLeft = "") And Not (lStyle = "")) Then m_Position = m_Position & "; left:" & lLeft
             ' prepare style to recognize top % 
-            If (Not (m_Top = "") And Not (m_Style = "")) Then m_Position = m_Position & "; top:" & m_Top
+            If (Not (lTop = "") And Not (lStyle = "")) Then m_Position = m_Position & "; top:" & lTop
         End If
     End Sub
 
@@ -533,11 +533,11 @@ Imports System.ComponentModel.Design
         m_URL = Request.Url.AbsolutePath
 
         ' Opera needs at least the language to be set
-        Dim inIE As Integer
+        Dim inOpera As Integer
         ' Under an Opera user agent mvDefault becomes mvEnglish, and the change is stored on the
         ' instance.
-        inIE = InStr(1, Request.ServerVariables("HTTP_USER_AGENT"), "Opera")
-        If inIE Then
+        inOpera = InStr(1, Request.ServerVariables("HTTP_USER_AGENT"), "Opera")
+        If inOpera Then
             If m_LanguageSetting = ASPLanguageSetting.mvDefault Then m_LanguageSetting = ASPLanguageSetting.mvEnglish
         End If
 
@@ -619,7 +619,7 @@ Imports System.ComponentModel.Design
     Private Sub CreateMonthView()
         Dim dDate As Date
         Dim dCurrent As Date
-        Dim dNextWeek As Date
+        Dim dPreviousMonth As Date
         Dim dToday As Date
         Dim iDay As Integer
         Dim iCurrentDay As Integer
@@ -628,11 +628,11 @@ Imports System.ComponentModel.Design
         Dim lNavigation As String
         Dim lStartDay As Integer
         Dim lTag As String
-        Dim m_Target As String = String.Empty
-        Dim lURL As String
+        Dim lTarget As String = String.Empty
+        Dim lHtml As String
         Dim lDhtml As String
-        Dim m_Highlight As String = String.Empty
-        Dim m_MULTIBROWSER As Integer
+        Dim lHighlight As String = String.Empty
+        Dim inNavigator As Integer
 
         ' Make sure the 'ComponentID' for autonomous site controls is assigned
         If m_ComponentID = "" Then m_ComponentID = "MV"
@@ -676,7 +676,7 @@ Imports System.ComponentModel.Design
         ' and trailing days always use m_URL.
         If m_RedirectURL = "" Then m_RedirectURL = m_URL
         ' TARGET is added only to the day links of the shown month.
-        If m_RedirectTarget <> "" Then m_Target = "TARGET=""" & m_RedirectTarget & """"
+        If m_RedirectTarget <> "" Then lTarget = "TARGET=""" & m_RedirectTarget & """"
         ' A width of 0 falls back to 180. The title cell gets m_Width - 65, e.g. 115 for 180,
         ' beside the two arrow cells of width 30.
         If m_Width = 0 Then m_Width = 180
@@ -688,14 +688,14 @@ Imports System.ComponentModel.Design
         RaiseEvent BeforeMonthShow(Me, System.EventArgs.Empty)
 
         ' Start rendering the table
-        lURL = "<TABLE WIDTH=""" & m_Width & """ HEIGHT=""" & m_Height & """ BORDER=1 CELLPADDING=0 CELLSPACING=0 " & _
+        lHtml = "<TABLE WIDTH=""" & m_Width & """ HEIGHT=""" & m_Height & """ BORDER=1 CELLPADDING=0 CELLSPACING=0 " & _
             " BORDERCOLOR=#C0C0C0>"
         ' Render the table
-        lURL = lURL & "<TR><TD>"
+        lHtml = lHtml & "<TR><TD>"
         ' Nested: render the navigation bar
-        lURL = lURL & "<TABLE WIDTH=100% BORDER=0 HEIGHT=28 CELLPADDING=0 CELLSPACING=0 >"
+        lHtml = lHtml & "<TABLE WIDTH=100% BORDER=0 HEIGHT=28 CELLPADDING=0 CELLSPACING=0 >"
 
-        lURL = lURL & "<TR BGCOLOR=""" & m_TitleBackColor & """>"
+        lHtml = lHtml & "<TR BGCOLOR=""" & m_TitleBackColor & """>"
         ' NavDHTML is a template. #PAGE# becomes the page path and #QUERYSTRING# becomes
         ' "?<ComponentID>=<date><QueryString>", here for the previous month.
         lDhtml = Replace(m_NavDHTML, "#PAGE#", m_URL)
@@ -706,26 +706,26 @@ Imports System.ComponentModel.Design
         ' NavDHTML markup and no HREF.
         If m_ForceNavDHTML Then
             ' Force Dynamic HTML
-            lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
+            lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
             ' Translating 'Fire and Forget' Navigation Code For 'Previous Month Year, Previous Month' 
             If m_NavigateYears Then
-                lURL = lURL & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
                     lNavigation & " >" & _
                     "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                     "<B>&nbsp;<&nbsp;</B></FONT></A>"
             End If
-            lURL = lURL & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
+            lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
                 lNavigation & " >" & _
                 "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                 "<B>&nbsp;<&nbsp;</B></FONT></A>"
-            lURL = lURL & "</TD>"
+            lHtml = lHtml & "</TD>"
         Else
             ' Backward Navigation
             If m_AutoPostBack Then
-                lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
+                lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
                 ' Using the invisible postback button to refetch with improved result
                 If m_NavigateYears Then
-                    lURL = lURL & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                    lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
                         "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                         m_ComponentID & "=" & SubtractOneYear(dCurrent) & m_QueryString & "';" & _
                         Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & _
@@ -733,19 +733,19 @@ Imports System.ComponentModel.Design
                         "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                         "<B>&nbsp;<&nbsp;</B></FONT></A>"
                 End If
-                lURL = lURL & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
                     "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                     m_ComponentID & "=" & SubtractOneMonth(dCurrent) & m_QueryString & "';" & _
                     Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & _
                     lNavigation & " >" & _
                     "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                     "<B>&nbsp;<&nbsp;</B></FONT></A>"
-                lURL = lURL & "</TD>"
+                lHtml = lHtml & "</TD>"
             Else
-                lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
+                lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
                 ' Using pure 'Fire and forget' HTML code
                 If m_NavigateYears Then
-                    lURL = lURL & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                    lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
                         "HREF=""" & m_URL & "?" & m_ComponentID & "=" & SubtractOneYear(dCurrent) & m_QueryString & """ " & _
                         lNavigation & " >" & _
                         "<FONT COLOR=""" & m_TitleForeColor & """>" & _
@@ -753,18 +753,18 @@ Imports System.ComponentModel.Design
                 End If
                 ' Only the plain month arrows carry Circle forward. The year arrows and postback
                 ' links drop it, and without Circle the check that turns off ShowToday is skipped.
-                lURL = lURL & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                lHtml = lHtml & "<A ID=mv_nav_" & SubtractOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
                     "HREF=""" & m_URL & "?" & m_ComponentID & "=" & SubtractOneMonth(dCurrent) & "&Circle=" & _
                     HttpUtility.UrlEncode(Request.QueryString("Circle")) & m_QueryString & """ " & _
                     lNavigation & " >" & _
                     "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                     "<B>&nbsp;<&nbsp;</B></FONT></A>"
-                lURL = lURL & "</TD>"
+                lHtml = lHtml & "</TD>"
             End If
         End If
 
         ' Render the Year/Month display
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER WIDTH=""" & (m_Width - 65) & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER WIDTH=""" & (m_Width - 65) & """>" & _
             "<B><FONT COLOR=""" & m_TitleForeColor & """>" & dCurrent.ToString(System.Globalization.DateTimeFormatInfo.CurrentInfo.YearMonthPattern) & "</FONT></B></TD>"
 
         ' Rebuilt with the next month's date for the forward arrows.
@@ -774,20 +774,20 @@ Imports System.ComponentModel.Design
 
         ' Forward Navigation
         If m_ForceNavDHTML Then
-            lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
+            lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
             ' Translating 'Fire and Forget' Navigation Code For 'Next Month, Next Month Year' 
-            lURL = lURL & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
+            lHtml = lHtml & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
                 "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                 "<B>&nbsp;>&nbsp;</B></FONT></A>"
             If m_NavigateYears Then
-                lURL = lURL & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
+                lHtml = lHtml & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
                  "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                  "<B>&nbsp;>&nbsp;</B></FONT></A>"
             End If
-            lURL = lURL & "</TD>"
+            lHtml = lHtml & "</TD>"
         ElseIf m_AutoPostBack Then
-            lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
-            lURL = lURL & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
+            lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
+            lHtml = lHtml & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
                 "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                 m_ComponentID & "=" & AddOneMonth(dCurrent) & m_QueryString & "';" & _
                 Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & _
@@ -795,7 +795,7 @@ Imports System.ComponentModel.Design
                 "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                 "<B>&nbsp;>&nbsp;</B></FONT></A>"
             If m_NavigateYears Then
-                lURL = lURL & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                lHtml = lHtml & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
                     "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                     m_ComponentID & "=" & AddOneYear(dCurrent) & m_QueryString & "';" & _
                     Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & _
@@ -803,65 +803,64 @@ Imports System.ComponentModel.Design
                     "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                     "<B>&nbsp;>&nbsp;</B></FONT></A>"
             End If
-            lURL = lURL & "</TD>"
+            lHtml = lHtml & "</TD>"
         Else
-            lURL = lURL & "<TD ALIGN=CENTER WIDTH=30>"
-            lURL = lURL & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
+            lHtml = lHtml & "<TD ALIGN=CENTER WIDTH=30>"
+            lHtml = lHtml & "<A ID=mv_nav_" & AddOneMonth(dCurrent) & " CLASS=""" & m_Class & """ " & _
                 "HREF=""" & m_URL & "?" & m_ComponentID & "=" & AddOneMonth(dCurrent) & "&Circle=" & _
                 HttpUtility.UrlEncode(Request.QueryString("Circle")) & m_QueryString & """ " & _
                 lNavigation & " >" & _
                 "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                 "<B>&nbsp;>&nbsp;</B></FONT></A>"
             If m_NavigateYears Then
-                lURL = lURL & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
+                lHtml = lHtml & "<A ID=mv_nav_" & AddOneYear(dCurrent) & " CLASS=""" & m_Class & """ " & _
                     "HREF=""" & m_URL & "?" & m_ComponentID & "=" & AddOneYear(dCurrent) & m_QueryString & """ " & _
                     lNavigation & " >" & _
                     "<FONT COLOR=""" & m_TitleForeColor & """>" & _
                     "<B>&nbsp;>&nbsp;</B></FONT></A>"
             End If
-            lURL = lURL & "</TD>"
+            lHtml = lHtml & "</TD>"
         End If
-        lURL = lURL & "</TR></TABLE>"
+        lHtml = lHtml & "</TR></TABLE>"
 
         ' Nested: render the day names and render the days
-        lURL = lURL & "<TABLE BGCOLOR=" & m_MonthBackColor & " WIDTH=100% HEIGHT=""" & m_Height - 50 & """ BORDER=0 CELLPADDING=0 CELLSPACING=1 >"
-        lURL = lURL & "<TR>"
+        lHtml = lHtml & "<TABLE BGCOLOR=" & m_MonthBackColor & " WIDTH=100% HEIGHT=""" & m_Height - 50 & """ BORDER=0 CELLPADDING=0 CELLSPACING=1 >"
+        lHtml = lHtml & "<TR>"
         ' Day-name headers use the title background colour as their text colour.
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(1) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(2) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(3) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(4) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(5) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(6) & "</FONT></TD>"
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><FONT COLOR=""" & m_TitleBackColor & """>" & _
             ForceDayName(7) & "</FONT></TD>"
-        lURL = lURL & "</TR>"
+        lHtml = lHtml & "</TR>"
 
         ' Start writing to Response OBJECT
-        lURL = lURL & "<TR>"
+        lHtml = lHtml & "<TR>"
 
         If m_ViewSource Then
-            m_Source = m_Source & lURL
+            m_Source = m_Source & lHtml
         Else
-            Response.Write(lURL)
+            Response.Write(lHtml)
         End If
-        lURL = ""
+        lHtml = ""
 
 
         ' Define starting date to start writing days in month
         If (lStartDay <> 1) Then
             ' Prepare overlapping values for first week
             iCurrentDay = 1
-            ' Only the month and year of dNextWeek are read here. It names the previous month, not
-            ' a week.
-            dNextWeek = SubtractOneMonth(dCurrent)
-            iTrailingDay = GetDaysInMonth(Month(dNextWeek), Year(dNextWeek))
+            ' Only the month and year of dPreviousMonth are read here.
+            dPreviousMonth = SubtractOneMonth(dCurrent)
+            iTrailingDay = GetDaysInMonth(Month(dPreviousMonth), Year(dPreviousMonth))
             ' Start number for the leading cells of the previous month. With lStartDay 4 (the
             ' month starts on a Wednesday) and a 30-day previous month, 30 - 4 + 2 = 28, so the
             ' three cells before the 1st show 28, 29 and 30.
@@ -873,7 +872,7 @@ Imports System.ComponentModel.Design
                 If m_AutoPostBack And Not m_ForceNavDHTML Then
                     ' Render trailing days of last month on 
                     ' Respective position for current FIRST WEEK OF MONTH
-                    lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
+                    lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
                         "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                         m_ComponentID & "=" & _
                         SubtractOneMonth(dCurrent, iTrailingDay) & m_QueryString & "';" & _
@@ -882,7 +881,7 @@ Imports System.ComponentModel.Design
                 Else
                     ' SubtractOneMonth(dCurrent, iTrailingDay) turns the cell number into that
                     ' date of the previous month.
-                    lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
+                    lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
                         "HREF=""" & m_URL & "?" & m_ComponentID & "=" & _
                         SubtractOneMonth(dCurrent, iTrailingDay) & m_QueryString & """>" & _
                         "<FONT COLOR=""" & m_TrailingForeColor & """>" & iTrailingDay & "</FONT></A></TD>"
@@ -893,18 +892,18 @@ Imports System.ComponentModel.Design
         End If
 
         ' HighlightToday Color must be assigned!!
-        If (Trim(m_HighlightTodayColor) <> "") Then m_Highlight = " BGCOLOR=" & m_HighlightTodayColor
+        If (Trim(m_HighlightTodayColor) <> "") Then lHighlight = " BGCOLOR=" & m_HighlightTodayColor
 
         If m_ShowToday Then
             ' Highlight Today's day when applicable
             ' INCLUDEPICTURE STYLE IS SUPPORTED BY ALL BROWSERS EXCEPT NETSCAPE
             ' but it is safe to cancel out NS browsers!
-            m_MULTIBROWSER = InStr(1, Request.ServerVariables("HTTP_USER_AGENT"), "Nav")
-            If m_MULTIBROWSER = 0 Then
+            inNavigator = InStr(1, Request.ServerVariables("HTTP_USER_AGENT"), "Nav")
+            If inNavigator = 0 Then
                 dToday = Today
                 ' Apply a picture 'mv_today.gif' available in location indicated by 'ImagePath' property. 
                 ' This gif should have the same width/height as the DayXX.Gif images. 
-                m_Highlight = m_Highlight & " WIDTH=26 BACKGROUND=" & _
+                lHighlight = lHighlight & " WIDTH=26 BACKGROUND=" & _
                     m_ImagePath & "mv_today.gif "
             End If
         End If
@@ -921,13 +920,12 @@ Imports System.ComponentModel.Design
         Do Until iDay > iDaysInMonth
             ' Open the row of each later week; the first week's row is already open
             If iCurrentDay = 1 And iDay > 1 Then
-                lURL = lURL & "<TR>"
+                lHtml = lHtml & "<TR>"
             End If
             ' Assign current day to replace in DHTML code for current day of month being rendered
             lTag = dDate
             dDate = DateAdd(DateInterval.Day, 1, dDate)
             ' Create DHTML for DAYS OF MONTH
-            lDhtml = ""
             ' The #MV# placeholder in DHTML becomes this day's date string, while #PAGE# and
             ' #QUERYSTRING# are replaced as for NavDHTML.
             lDhtml = _
@@ -938,18 +936,18 @@ Imports System.ComponentModel.Design
 
             ' This branch compares with dToday, which holds today's date only when the ShowToday block
             ' above assigned it. Otherwise dToday keeps the Date default and no cell here takes
-            ' m_Highlight.
+            ' lHighlight.
             If m_ForceDHTML Then
                 ' Force Dynamic HTML
                 If (iDay = Day(dToday)) And _
                         (Month(dCurrent) = Month(dToday)) And _
                         (Year(dCurrent) = Year(dToday)) Then
                     ' Show different BACKCOLOR for CURRENT DAY
-                    lURL = lURL & "<TD " & m_Highlight & " ALIGN=CENTER>" & _
+                    lHtml = lHtml & "<TD " & lHighlight & " ALIGN=CENTER>" & _
                         "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
                         iDay & "</A></TD>"
                 Else
-                    lURL = lURL & "<TD ALIGN=CENTER>" & _
+                    lHtml = lHtml & "<TD ALIGN=CENTER>" & _
                         "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lNavigation & " >" & _
                         iDay & "</A></TD>"
                 End If
@@ -960,15 +958,15 @@ Imports System.ComponentModel.Design
                     If (iDay = Day(Today)) And _
                             (Month(dCurrent) = Month(Today)) And _
                             (Year(dCurrent) = Year(Today)) Then
-                        lURL = lURL & "<TD " & m_Highlight & " ALIGN=CENTER>" & _
-                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & m_Target & " " & _
+                        lHtml = lHtml & "<TD " & lHighlight & " ALIGN=CENTER>" & _
+                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lTarget & " " & _
                             "HREF=""javascript:document." & GetFormName() & ".action='" & m_RedirectURL & "?" & _
                             m_ComponentID & "=" & lTag & m_QueryString & "';" & _
                             Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & lNavigation & " >" & _
                             iDay & "</A></TD>"
                     Else
-                        lURL = lURL & "<TD ALIGN=CENTER>" & _
-                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & m_Target & " " & _
+                        lHtml = lHtml & "<TD ALIGN=CENTER>" & _
+                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lTarget & " " & _
                             "HREF=""javascript:document." & GetFormName() & ".action='" & m_RedirectURL & "?" & _
                             m_ComponentID & "=" & lTag & m_QueryString & "';" & _
                             Page.ClientScript.GetPostBackEventReference(Me, "Click") & """ " & lNavigation & " >" & _
@@ -980,13 +978,13 @@ Imports System.ComponentModel.Design
                     If (iDay = Day(Today)) And _
                             (Month(dCurrent) = Month(Today)) And _
                             (Year(dCurrent) = Year(Today)) Then
-                        lURL = lURL & "<TD " & m_Highlight & " ALIGN=CENTER>" & _
-                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & m_Target & " " & _
+                        lHtml = lHtml & "<TD " & lHighlight & " ALIGN=CENTER>" & _
+                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lTarget & " " & _
                             "HREF=""" & m_RedirectURL & "?" & m_ComponentID & "=" & lTag & m_QueryString & """ " & lNavigation & " >" & _
                             iDay & "</A></TD>"
                     Else
-                        lURL = lURL & "<TD ALIGN=CENTER>" & _
-                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & m_Target & " " & _
+                        lHtml = lHtml & "<TD ALIGN=CENTER>" & _
+                            "<A ID=mv_" & lTag & " CLASS=""" & m_Class & """ " & lTarget & " " & _
                             "HREF=""" & m_RedirectURL & "?" & m_ComponentID & "=" & lTag & m_QueryString & """ " & lNavigation & " >" & _
                             iDay & "</A></TD>"
                     End If
@@ -995,7 +993,7 @@ Imports System.ComponentModel.Design
 
             ' Close the week after the seventh day
             If iCurrentDay = 7 Then
-                lURL = lURL & "</TR>"
+                lHtml = lHtml & "</TR>"
                 iCurrentDay = 0
             End If
 
@@ -1005,11 +1003,11 @@ Imports System.ComponentModel.Design
 
         ' The day cells are written in one piece after the loop.
         If m_ViewSource Then
-            m_Source = m_Source & lURL
+            m_Source = m_Source & lHtml
         Else
-            Response.Write(lURL)
+            Response.Write(lHtml)
         End If
-        lURL = ""
+        lHtml = ""
 
         ' Write trailing days of next month
         If (iCurrentDay <> 1) Then
@@ -1018,7 +1016,7 @@ Imports System.ComponentModel.Design
                 If m_AutoPostBack And Not m_ForceNavDHTML Then
                     ' Render trailing days of next month on 
                     ' Respective position for current LAST WEEK OF MONTH
-                    lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
+                    lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
                         "HREF=""javascript:document." & GetFormName() & ".action='" & m_URL & "?" & _
                         m_ComponentID & "=" & _
                         AddOneMonth(dCurrent, iDay) & m_QueryString & "';" & _
@@ -1027,7 +1025,7 @@ Imports System.ComponentModel.Design
                 Else
                     ' AddOneMonth(dCurrent, iDay) turns the cell number into that date of the next
                     ' month.
-                    lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
+                    lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=CENTER><A STYLE=""text-decoration:none"" " & _
                         "HREF=""" & m_URL & "?" & m_ComponentID & "=" & _
                         AddOneMonth(dCurrent, iDay) & m_QueryString & """>" & _
                         "<FONT COLOR=""" & m_TrailingForeColor & """>" & iDay & "</FONT></A></TD>"
@@ -1035,33 +1033,33 @@ Imports System.ComponentModel.Design
                 iCurrentDay = iCurrentDay + 1
                 iDay = iDay + 1
             Loop
-            lURL = lURL & "</TR>"
+            lHtml = lHtml & "</TR>"
         End If
-        lURL = lURL & "</TABLE>"
+        lHtml = lHtml & "</TABLE>"
 
         ' Nested: Render the date values of Today
-        lURL = lURL & "<TABLE BGCOLOR=" & m_MonthBackColor & " WIDTH=100% BORDER=0 CELLPADDING=0 CELLSPACING=2 >"
-        lURL = lURL & "<TR>"
+        lHtml = lHtml & "<TABLE BGCOLOR=" & m_MonthBackColor & " WIDTH=100% BORDER=0 CELLPADDING=0 CELLSPACING=2 >"
+        lHtml = lHtml & "<TR>"
         ' The Today link sets both the date and Circle to today, so ShowToday stays on while the
         ' user remains in today's month.
-        lURL = lURL & "<TD CLASS=""" & m_Class & """ ALIGN=RIGHT><A STYLE=""text-decoration:none"" HREF=""" & m_URL & "?" & _
+        lHtml = lHtml & "<TD CLASS=""" & m_Class & """ ALIGN=RIGHT><A STYLE=""text-decoration:none"" HREF=""" & m_URL & "?" & _
             m_ComponentID & "=" & Today() & "&Circle=" & Today() & m_QueryString & """>" & _
             "<FONT COLOR=""#000000""><B>" & ForceTodayName() & ":&nbsp;" & Today() & "&nbsp;</B></FONT></A></TD>"
-        lURL = lURL & "</TR>"
-        lURL = lURL & "</TABLE>"
+        lHtml = lHtml & "</TR>"
+        lHtml = lHtml & "</TABLE>"
 
-        lURL = lURL & "</TD></TR>"
-        lURL = lURL & "</TABLE>"
+        lHtml = lHtml & "</TD></TR>"
+        lHtml = lHtml & "</TABLE>"
 
         ' Write Ending Table and Flush response.
         If m_ViewSource Then
-            m_Source = m_Source & lURL
+            m_Source = m_Source & lHtml
         Else
-            Response.Write(lURL)
+            Response.Write(lHtml)
         End If
         ' At this point all markup has been written to the response or appended to m_Source, and
         ' AfterMonthShow fires next.
-        lURL = ""
+        lHtml = ""
 
         ' We're all done. Time to fire 'AfterMonthShow' Event
         RaiseEvent AfterMonthShow(Me, System.EventArgs.Empty)
@@ -1074,13 +1072,13 @@ Imports System.ComponentModel.Design
 
     ' ====================================================================
     Private Function YearFirst() As Boolean
-        Dim dToday As String
+        Dim sToday As String
         Dim sYear As String
-        dToday = Today.ToShortDateString
+        sToday = Today.ToShortDateString
         sYear = Today.Year.ToString
         ' True when the short date starts with the four-digit year, as in "2024-03-15" rather than
         ' "15/03/2024".
-        YearFirst = dToday.StartsWith(sYear)
+        YearFirst = sToday.StartsWith(sYear)
     End Function
 
     ' ====================================================================
@@ -1350,7 +1348,7 @@ Imports System.ComponentModel.Design
 
     ' ====================================================================
     ' DEFAULT INITIALIZER Routine
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         ' ASPMonthView v5.01 improved parameters
         m_Visible = True
         ' Defaults are visible, 180 wide and height 0.
@@ -1360,7 +1358,7 @@ Imports System.ComponentModel.Design
 
     ' ====================================================================
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub ' INITIALIZER Routine
 
 End Class
