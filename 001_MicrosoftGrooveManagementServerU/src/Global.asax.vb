@@ -168,11 +168,11 @@ Public Class [Global]
 
         ' Sixteen base names, none repeated; Hashtable.Add throws on a duplicate key, so a new
         ' name added here must be unique.
-        Dim pattern As String() = New String(15) {"Site", "Data", "Common", "Errors", "Dialog", "Domains", "Email", "Groups", "LDAP", "Licenses", "Members", "Policy", "RBAC", "Relay", "Reports", "AuditLog"}
-        Dim filename As String
-        For Each filename In pattern
-            Dim rm As New ResourceManager("Microsoft.GrooveManagementServer.UI.Intl." & filename, GetResourcesAssembly())
-            ResourceManagerCollection.Add(filename, rm)
+        Dim ResourceNames As String() = New String() {"Site", "Data", "Common", "Errors", "Dialog", "Domains", "Email", "Groups", "LDAP", "Licenses", "Members", "Policy", "RBAC", "Relay", "Reports", "AuditLog"}
+        Dim ResourceName As String
+        For Each ResourceName In ResourceNames
+            Dim rm As New ResourceManager("Microsoft.GrooveManagementServer.UI.Intl." & ResourceName, GetResourcesAssembly())
+            ResourceManagerCollection.Add(ResourceName, rm)
         Next
 
         ' Follows the .NET layout in which satellite resource assemblies sit in culture-named
@@ -257,7 +257,7 @@ Public Class [Global]
 
         ResourceManagerCollection.Clear()
 
-        Dim ProcessToKill As New System.Diagnostics.Process
+        Dim ProcessToKill As System.Diagnostics.Process
 
         ProcessToKill = System.Diagnostics.Process.GetCurrentProcess()
 

@@ -143,7 +143,7 @@ Public Class ReportFilterLogic
             ret &= m_FilterDefs(i).SQLName + ":"
             ret &= CType(m_FilterDefs(i).Type, Integer) & ":"
             ret &= CType(m_FilterDefs(i).DropDownType, Integer) & ":"
-            ret &= CType(m_FilterDefs(i).ValueColumnName, String) & ":"
+            ret &= m_FilterDefs(i).ValueColumnName & ":"
             ret &= CType(m_FilterDefs(i).ValueColumnType, Integer) & ":"
             ret &= CType(m_FilterDefs(i).IsRequired, String) & ":"
             ret &= CType(m_FilterDefs(i).RequiredOrder, String) & ":"
@@ -181,11 +181,10 @@ Public Class ReportFilterLogic
     End Function
 
     Public Sub LoadFilterDefinitionsFromString(ByVal i_PackedData As String)
-        Dim FilterDefString As String = i_PackedData
         Dim FilterDefsStr() As String
         Dim FilterDefStr() As String
 
-        FilterDefsStr = FilterDefString.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
+        FilterDefsStr = i_PackedData.Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
         ReDim m_FilterDefs(FilterDefsStr.Length - 1)
 
         Dim FilterDef As FilterDefinition
@@ -259,8 +258,8 @@ Public Class ReportFilterLogic
 
                 If i_FieldType = FilterTypes.DateTimeWithNulls Then
                     '' this list follows the order of DateComparatorIndex
-                    Dim temp As System.Web.UI.WebControls.ListItem = i_DDL.Items.FindByText(GMSResource.GetString("Data.Comparator_Before"))
-                    temp.Value = "(({0} IS NOT NULL) AND ({0} < 'xxx 00:00:00'))"
+                    Dim BeforeItem As System.Web.UI.WebControls.ListItem = i_DDL.Items.FindByText(GMSResource.GetString("Data.Comparator_Before"))
+                    BeforeItem.Value = "(({0} IS NOT NULL) AND ({0} < 'xxx 00:00:00'))"
                     i_DDL.Items.Add(New ListItem(GMSResource.GetString("Data.Comparator_Never"), "{0} IS NULL"))
                 End If
 
